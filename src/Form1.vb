@@ -45,9 +45,13 @@ HELP MENU
                     Chat.SendMessage("This BOT has been created by SampleDev for GitHub ! [https://github.com/SampleDev]")
                 ElseIf Body = "whatsnew" Then
                     ' This blocks the handler until the page arrives; the page text is posted
-                    ' unchanged.
-                    Dim source As String = WC.DownloadString("http://botnews.example/whatsnew.html")
-                    Chat.SendMessage("On GitHub : " & source)
+                    ' unchanged. A page that can't be had gets a reply that says so.
+                    Try
+                        Dim source As String = WC.DownloadString("http://botnews.example/whatsnew.html")
+                        Chat.SendMessage("On GitHub : " & source)
+                    Catch ex As WebException
+                        Chat.SendMessage("Can't get the news, try again later !")
+                    End Try
                 Else
                     Chat.SendMessage("Command not found ! > !help")
                 End If

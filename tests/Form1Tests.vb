@@ -80,8 +80,11 @@ Public Class Form1Tests
         Assert.Equal(4, Log().Length)
     End Sub
 
-    <Fact>
-    Public Sub WhatsNewPostsTheServedPage()
+    ' Nothing for the page: the server has none, and the bot says so.
+    <Theory>
+    <InlineData("Version 2 is out.", "On GitHub : Version 2 is out.")>
+    <InlineData(Nothing, "Can't get the news, try again later !")>
+    Public Sub WhatsNewPostsTheServedPage(Page As String, Reply As String)
         Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
         Probe.Start()
         Dim Port As Integer = CType(Probe.LocalEndpoint, IPEndPoint).Port
@@ -89,8 +92,8 @@ Public Class Form1Tests
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName
         Dim Server As New Thread(Sub() botnews.Server.Main({Port.ToString})) With {.IsBackground = True}
         Server.Start()
-        File.WriteAllText("whatsnew.html", "Version 2 is out.")
+        If Page IsNot Nothing Then File.WriteAllText("whatsnew.html", Page)
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & Port)
-        Assert.Equal("On GitHub : Version 2 is out." & Environment.NewLine, Chat("alice: !whatsnew" & vbLf, "On GitHub"))
+        Assert.Equal(Reply & Environment.NewLine, Chat("alice: !whatsnew" & vbLf, Reply))
     End Sub
 End Class
