@@ -22,7 +22,6 @@ Public Class Form1
         If Status = TChatMessageStatus.cmsReceived Or Status = TChatMessageStatus.cmsSent Then
             Dim Body As String = Msg.Body
             Dim Chat As Chat = Msg.Chat
-            Dim Be As String() = Body.Split(" "c)
             Dim WC As New WebClient
             If Body.StartsWith(Trigger) Then
                 ListBox1.Items.Add(Date.Now.ToLongTimeString & ": Command '" & Body & "' by " & Msg.Sender.Handle)
